@@ -53,8 +53,8 @@ Public Class FrmCompras
         Dim strCurrentRunningApp = Assembly.GetExecutingAssembly().Location
         ' The shortcut lives under the system drive root; for example, a system directory on C:
         ' gives "C:\SierraWebApi\Compras_POST.lnk".
-        If Not File.Exists(Path.GetPathRoot(Environment.SystemDirectory) & "SierraWebApi\Compras_POST.lnk") Then
-            Call CreateShortCut(strCurrentRunningApp, Path.GetPathRoot(Environment.SystemDirectory) & "SierraWebApi\", "Compras_POST")
+        If Not File.Exists(Path.GetPathRoot(Path.Combine("/", Environment.SystemDirectory)) & "SierraWebApi\Compras_POST.lnk") Then
+            Call CreateShortCut(strCurrentRunningApp, Path.GetPathRoot(Path.Combine("/", Environment.SystemDirectory)) & "SierraWebApi\", "Compras_POST")
         End If
         AddToTxbTask(strMessage & vbCrLf & StrTaskData)
     End Sub
@@ -159,11 +159,12 @@ Public Class FrmCompras
         Dim ocx As New SSierra_Dll.OpeCompras
         Dim jsonString As String = ocx.GenerateCompras("today")
         Dim compInt As ComprasInternal
+        Directory.CreateDirectory(mPathAppDocs & "Data")
         Try
             Dim utf8WithoutBom As New System.Text.UTF8Encoding(False)
             ' The raw library reply is written before its status is checked, so it is kept even
             ' when generation fails.
-            Using sink As New System.IO.StreamWriter(mPathAppDocs & "data\comprasInternal.json", False, utf8WithoutBom)
+            Using sink As New System.IO.StreamWriter(mPathAppDocs & "Data\comprasInternal.json", False, utf8WithoutBom)
                 sink.Write(jsonString)
             End Using
         Catch ex As Exception
@@ -172,7 +173,6 @@ Public Class FrmCompras
         compInt = JsonConvert.DeserializeObject(Of ComprasInternal)(jsonString)
         ' The status is compared as the string "200", not as a number.
         If compInt.status = "200" Then
-            Directory.CreateDirectory(mPathAppDocs & "Data")
             Try
                 Dim compras As String = JsonConvert.SerializeObject(compInt.comprasResponse, Formatting.Indented)
                 Try
@@ -276,6 +276,9 @@ Public Class FrmCompras
             Using cn As New SQLiteConnection(mStrSQLiteConnString)
                 Using cmd As New SQLiteCommand(compSql, cn)
                     cn.Open()
+                    Using create As New SQLiteCommand("CREATE TABLE IF NOT EXISTS compras (sucursal TEXT, factura TEXT, fecha TEXT, subTotal NUMERIC, iva NUMERIC, total NUMERIC)", cn)
+                        create.ExecuteNonQuery()
+                    End Using
                     ' mBolTrans is only set to True by BtnSend, so scheduled runs through "/post"
                     ' take the branch without a transaction.
                     If mBolTrans Then
