@@ -6,7 +6,7 @@ Public Module ModGlobals
 
     Public RunningSystem As String
     ' The program folder, with its trailing separator: the settings file, the log and Data live here.
-    Public mPathAppDocs As String = AppDomain.CurrentDomain.BaseDirectory
+    Public mPathAppDocs As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
     Public mPathINIFile As String = mPathAppDocs & "ComprasPOST.ini"
     ' SQLite is native code: its path takes the platform's separator.
     Public mStrSQLiteConnString As String = "Data Source=" & Path.Combine(mPathAppDocs, "Data", "Compras.db")
@@ -34,6 +34,7 @@ Public Module ModGlobals
             mStrTokenCompras = valores("TokenCompras")
             mStrOpeLic = valores("OpeLic")
             mBolTokenMandala = valores("TokenMandala") = "1"
+            WriteActivityLog("Settings read: " & strPath, 0)
             Return True
         Catch ex As Exception
             WriteActivityLog("ReadIniFile - " & ex.Message, 2, ex)
@@ -50,6 +51,7 @@ Public Module ModGlobals
                 "TokenCompras=" & mStrTokenCompras,
                 "OpeLic=" & mStrOpeLic,
                 "TokenMandala=" & If(mBolTokenMandala, "1", "0")})
+            WriteActivityLog("Settings saved: " & strPath, 0)
             Return True
         Catch ex As Exception
             WriteActivityLog("SaveIniFile - " & ex.Message, 2, ex)
