@@ -243,6 +243,7 @@ Partial Class FrmCompras
         '
         Me.NUpDw.Location = New System.Drawing.Point(77, 115)
         Me.NUpDw.Maximum = New Decimal(New Integer() {180, 0, 0, 0})
+        Me.NUpDw.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
         Me.NUpDw.Name = "NUpDw"
         Me.NUpDw.Size = New System.Drawing.Size(40, 20)
         Me.NUpDw.TabIndex = 23

@@ -90,7 +90,7 @@ Public Class FrmCompras
     Public Sub Create_task()
         Try
             ' With the value 10, the first run is ten minutes from now and then repeats every ten
-            ' minutes. NUpDw allows 0 to 180.
+            ' minutes. NUpDw allows 1 to 180.
             Dim treinta As Integer = CType(NUpDw.Value, Integer)
             taskStartTime = Date.Now.AddMinutes(treinta)
             Dim strTaskName As String = strNombreTarea
@@ -222,6 +222,9 @@ Public Class FrmCompras
                         strMsg = "Error POSTING file: " & strJsonComprasFileName & " - " & resulth.StatusCode.ToString & " - " & strRequest
                         WriteActivityLog(strMsg, 2)
                     End If
+                    resulth.Dispose()
+                    httpContent.Dispose()
+                    newClient.Dispose()
                 Else
                     strMsg = "No hay nuevas compras!"
                     WriteActivityLog(strMsg, 0)
@@ -354,21 +357,25 @@ Public Class FrmCompras
         ' Avoid writing confirmations after each sql statement
         objCmd = New SQLiteCommand("PRAGMA synchronous=OFF", cn)
         objCmd.ExecuteNonQuery()
+        objCmd.Dispose()
         ' Avoid counting rows
         objCmd = New SQLiteCommand("PRAGMA count_changes=OFF", cn)
         objCmd.ExecuteNonQuery()
+        objCmd.Dispose()
         ' Keep journal in memory
         objCmd = New SQLiteCommand("PRAGMA journal_mode=MEMORY", cn)
         objCmd.ExecuteNonQuery()
+        objCmd.Dispose()
         ' Keep temp tables in memory
         objCmd = New SQLiteCommand("PRAGMA temp_store=MEMORY", cn)
         objCmd.ExecuteNonQuery()
+        objCmd.Dispose()
     End Sub
 
     Private Sub BGWCompras_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BGWCompras.DoWork
-        ' The settings are saved and read back first, so the send uses the values currently in the
-        ' text boxes.
-        Call SaveIni()
+        ' The settings are saved and read back first, on the UI thread that owns the text boxes, so
+        ' the send uses the values currently in them.
+        Call Me.Invoke(New MethodInvoker(AddressOf SaveIni))
         Call SendFile()
     End Sub
 
