@@ -91,8 +91,8 @@ Public Class FrmCompras
         Try
             ' With the value 10, the first run is ten minutes from now and then repeats every ten
             ' minutes. NUpDw allows 1 to 180.
-            Dim treinta As Integer = CType(NUpDw.Value, Integer)
-            taskStartTime = Date.Now.AddMinutes(treinta)
+            Dim minutos As Integer = CType(NUpDw.Value, Integer)
+            taskStartTime = Date.Now.AddMinutes(minutos)
             Dim strTaskName As String = strNombreTarea
             ' create the task
             Dim td As TaskDefinition = ts.NewTask
@@ -104,10 +104,10 @@ Public Class FrmCompras
             Dim t As New TimeTrigger
             With t
                 .Enabled = True
-                .StartBoundary = Date.Now.AddMinutes(treinta)
+                .StartBoundary = Date.Now.AddMinutes(minutos)
             End With
             With DirectCast(t, Trigger)
-                .Repetition.Interval = TimeSpan.FromMinutes(treinta)
+                .Repetition.Interval = TimeSpan.FromMinutes(minutos)
             End With
             td.Triggers.Add(t)
 
