@@ -66,16 +66,14 @@ Public Class FrmCompras
     ''' </summary>
     Public Function List_task() As String
         Dim TaskData As String
-        Dim strTaskName As String
         Dim TaskFld As TaskFolder
 
         TaskData = String.Empty
         Try
-            strTaskName = strNombreTarea
             TaskFld = ts.GetFolder("\")
-            For Each tasks In TaskFld.Tasks
-                If tasks.Name.ToString = strTaskName Then
-                    TaskData = ("Datos de tarea programada: ( " & tasks.Definition.Triggers(0).ToString & " )")
+            For Each task In TaskFld.Tasks
+                If task.Name = strNombreTarea Then
+                    TaskData = ("Datos de tarea programada: ( " & task.Definition.Triggers(0).ToString & " )")
                     Exit For
                 Else
                     TaskData = ("Datos de tarea programada: ( No se encuentra tarea programada )")
@@ -93,7 +91,6 @@ Public Class FrmCompras
             ' minutes. NUpDw allows 1 to 180.
             Dim minutos As Integer = CType(NUpDw.Value, Integer)
             taskStartTime = Date.Now.AddMinutes(minutos)
-            Dim strTaskName As String = strNombreTarea
             ' create the task
             Dim td As TaskDefinition = ts.NewTask
             ' The task runs this same executable, with the current directory at creation time as
@@ -124,7 +121,7 @@ Public Class FrmCompras
             ' The task runs with highest privileges.
             td.Principal.RunLevel = TaskRunLevel.Highest
 
-            ts.RootFolder.RegisterTaskDefinition(strTaskName, td)
+            ts.RootFolder.RegisterTaskDefinition(strNombreTarea, td)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
