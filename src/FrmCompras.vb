@@ -149,7 +149,6 @@ Public Class FrmCompras
     End Sub
 
     Public Sub SendFile()
-        Dim lastRun As New lastRun_Data
         Dim strMsg As String
         Dim strJsonComprasFileName As String = mPathAppDocs & "Data\compras.json"
         TxbTaskClear()
@@ -198,28 +197,25 @@ Public Class FrmCompras
                         ' "X-API-KEY/". This puts the token into the request URI.
                         mStrUriCompras = mStrUriCompras.TrimEnd("/") + "/X-API-KEY/" + mStrTokenCompras
                     End If
-                    Dim resulth As HttpResponseMessage = Nothing
-                    resulth = newClient.PostAsync(New Uri(mStrUriCompras), httpContent).Result
-                    Dim resultCode As String = CType(resulth.StatusCode, Int32)
-                    Dim resultDesc As String = resulth.StatusCode.ToString
-                    If resulth.IsSuccessStatusCode Then
-                        Dim result As String = resulth.Content.ReadAsStringAsync().Result
+                    Dim response As HttpResponseMessage = newClient.PostAsync(New Uri(mStrUriCompras), httpContent).Result
+                    If response.IsSuccessStatusCode Then
+                        Dim result As String = response.Content.ReadAsStringAsync().Result
                         strMsg = "POSTED " & strJsonComprasFileName & ", " & bytesPost.ToString & " bytes. " & vbCrLf & result
                         WriteActivityLog(strMsg, 0)
                         ' Invoices are stored locally and lastRun is saved only after a 2xx reply.
                         ' A failed post leaves both untouched.
                         Call SaveLastComp(compInt)
                     Else
-                        Dim strRequest As String = resulth.RequestMessage.ToString
+                        Dim strRequest As String = response.RequestMessage.ToString
                         ' The request text includes the URI, which may carry the token, so the
                         ' token is masked before the request is logged.
                         If Not String.IsNullOrEmpty(mStrTokenCompras) Then
                             strRequest = strRequest.Replace(mStrTokenCompras, "***")
                         End If
-                        strMsg = "Error POSTING file: " & strJsonComprasFileName & " - " & resulth.StatusCode.ToString & " - " & strRequest
+                        strMsg = "Error POSTING file: " & strJsonComprasFileName & " - " & response.StatusCode.ToString & " - " & strRequest
                         WriteActivityLog(strMsg, 2)
                     End If
-                    resulth.Dispose()
+                    response.Dispose()
                     httpContent.Dispose()
                     newClient.Dispose()
                 Else
