@@ -20,8 +20,8 @@ Public Class FrmCompras
 
     Private Sub FrmCompras_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         RunningSystem = "Compras"
-        Dim strMessage As String = New String("")
-        Dim StrTaskData As String = New String("")
+        Dim strMessage As String = String.Empty
+        Dim StrTaskData As String = String.Empty
         Dim I As Integer
 
         ' The interval is not stored in the settings file. It starts at 10 on every load.
@@ -241,8 +241,8 @@ Public Class FrmCompras
         mStrUriCompras = TxbUri.Text.Trim
         mStrTokenCompras = TxbToken.Text.Trim
         mStrOpeLic = TxbSvrLic.Text.Trim
-        Dim strMessage1 As String = New String("")
-        Dim strMessage2 As String = New String("")
+        Dim strMessage1 As String = String.Empty
+        Dim strMessage2 As String = String.Empty
         ' If saving or reading fails, its message stays empty, but both lines are still shown.
         If SaveIniFile(mPathINIFile) Then
             strMessage1 = Date.Now.ToString("yyyy/MM/dd HH:mm:ss") & " - " & "Datos grabados correctamente."
